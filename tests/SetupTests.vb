@@ -3,9 +3,10 @@ Public Class PagesTests
     Private Const Site As String = "http://127.0.0.1:8080/"
     Private Shared ReadOnly Config As XDocument = XDocument.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "web.config"))
     Private Shared ReadOnly Prefix As String = Config...<add>.First(Function(Setting) Setting.@key = "DBPrefix").@value
+    Private Shared ReadOnly ConnectionString As String = Config...<add>.First(Function(Setting) Setting.@name = "BraleMex").@connectionString
 
     Private Shared Sub Run(ByVal SQL As String)
-        Using Connection As New OdbcConnection(Config...<add>.First(Function(Setting) Setting.@name = "BraleMex").@connectionString)
+        Using Connection As New OdbcConnection(ConnectionString)
             Connection.Open()
             Call New OdbcCommand(SQL, Connection).ExecuteNonQuery()
         End Using
