@@ -36,23 +36,23 @@ Partial Public Class SQLSetup : Inherits Page
                 Dim TestResult As OdbcDataReader = BraleMex.Global.Database.Read("SELECT " & CheckSettings & " FROM " & TableNameString, 0)
 
                 If TestResult.HasRows Then
-                    InformationPanel.Visible = CBool("false")
-                    MessagePanel.Visible = CBool("true")
+                    InformationPanel.Visible = False
+                    MessagePanel.Visible = True
                     Message.Text = "You have already installed your database.  Please delete this file from your server for security." & _
                         "<br /><br />" & _
                         "If you are attempting to update your forums to the latest version, <a href=""setup-update.aspx"">click here</a>."
                 Else
-                    InformationPanel.Visible = CBool("true")
+                    InformationPanel.Visible = True
                 End If
 
                 TestResult.Close()
             Catch ex As OdbcException
-                MessagePanel.Visible = CBool("true")
+                MessagePanel.Visible = True
                 Message.Text = "<b>ERROR:</b> There was a SQL error during setup.  View the error message below and then <a href=""setup.aspx"">Click Here</a> to try again." & _
                     "<br /><br />" & _
                     ex.ToString
             Catch ex As Exception
-                MessagePanel.Visible = CBool("true")
+                MessagePanel.Visible = True
                 Message.Text = "<b>ERROR:</b> There was an error during setup.  View the error message below and then <a href=""setup.aspx"">Click Here</a> to try again." & _
                     "<br /><br />" & _
                     ex.ToString
@@ -64,8 +64,8 @@ Partial Public Class SQLSetup : Inherits Page
 #Region "Submit Information"
 
     Public Sub SubmitInformation(ByVal sender As Object, ByVal e As EventArgs)
-        InformationPanel.Visible = CBool("false")
-        TemplatePanel.Visible = CBool("true")
+        InformationPanel.Visible = False
+        TemplatePanel.Visible = True
 
         Application("AdminUsername") = BraleMex.Global.Functions.RepairString(AdminUsername.Text, 1)
         Application("AdminPassword") = BraleMex.Global.Functions.Encrypt(AdminPassword.Text)
@@ -78,8 +78,8 @@ Partial Public Class SQLSetup : Inherits Page
 
 #Region "Send Template"
     Public Sub SubmitTemplate(ByVal sender As Object, ByVal e As EventArgs)
-        TemplatePanel.Visible = CBool("false")
-        FinalOptionsPanel.Visible = CBool("true")
+        TemplatePanel.Visible = False
+        FinalOptionsPanel.Visible = True
 
         Application("AdminUsername") = Application("AdminUsername")
         Application("AdminPassword") = Application("AdminPassword")

@@ -93,25 +93,25 @@ Partial Public Class Update
 				' "3.2" must match the version set by the last probe. If a newer probe is
 				' added and this stays, that install is offered an upgrade.
 				If CurrentVersion = "3.2" Then
-					SetupForm.Visible = "false"
-					MessagePanel.Visible = "true"
+					SetupForm.Visible = False
+					MessagePanel.Visible = True
 					Message.Text = "You have already installed version 3.2.  Please delete this file from your server for security."
 				ElseIf CurrentVersion = "-1" Then
-					SetupForm.Visible = "false"
-					MessagePanel.Visible = "true"
+					SetupForm.Visible = False
+					MessagePanel.Visible = True
 					Message.Text = "You have not run the full installation yet.  <a href=""setup.aspx"">Click Here</a> to install the latest version."
 				Else
 					' The detected version travels on the button so the postback knows which
 					' version to upgrade from.
 					Submit.CommandArgument = CurrentVersion
-					SetupForm.Visible = "true"
+					SetupForm.Visible = True
 				End If
 
 			Catch ex As System.Data.Odbc.OdbcException
-				MessagePanel.Visible = "true"
+				MessagePanel.Visible = True
 				Message.Text = "<b>ERROR:</b> There was a SQL error during setup.  View the error message below and then <a href=""setup.aspx"">Click Here</a> to try again.<br /><br />" & ex.ToString
 			Catch ex As Exception
-				MessagePanel.Visible = "true"
+				MessagePanel.Visible = True
 				Message.Text = "<b>ERROR:</b> There was an error during setup.  View the error message below and then <a href=""setup.aspx"">Click Here</a> to try again.<br /><br />" & ex.ToString
 			End Try
 
