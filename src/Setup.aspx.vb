@@ -33,7 +33,7 @@ Partial Public Class SQLSetup : Inherits Page
             End If
 
             Try
-                Dim TestResult As OdbcDataReader = BraleMex.Global.Database.Read("SELECT " & CheckSettings & " FROM " & TableNameString, 0)
+                Dim TestResult As OdbcDataReader = BraleMex.Global.Database.Read("SELECT " & CheckSettings & " FROM " & TableNameString, CommandBehavior.Default)
 
                 If TestResult.HasRows Then
                     InformationPanel.Visible = False
