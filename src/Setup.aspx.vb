@@ -21,19 +21,19 @@ Partial Public Class SQLSetup : Inherits Page
 #Region "Check For Previous Installation"
     Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
         If Not Page.IsPostBack Then
-            Dim CheckSettings As String = ""
-            Dim TableNameString As String = ""
+            Dim NameColumn As String = ""
+            Dim CatalogFilter As String = ""
 
             If BraleMex.Global.Database.DBType = "MySQL" Then
-                CheckSettings = "table_name"
-                TableNameString = "information_schema.tables WHERE table_schema = '" & BraleMex.Global.Database.GetDBName() & "' AND table_name = '" & BraleMex.Global.Database.DBPrefix & "_SETTINGS'"
+                NameColumn = "table_name"
+                CatalogFilter = "information_schema.tables WHERE table_schema = '" & BraleMex.Global.Database.GetDBName() & "' AND table_name = '" & BraleMex.Global.Database.DBPrefix & "_SETTINGS'"
             Else
-                CheckSettings = "NAME"
-                TableNameString = "sysobjects WHERE NAME = '" & BraleMex.Global.Database.DBPrefix & "_SETTINGS'"
+                NameColumn = "NAME"
+                CatalogFilter = "sysobjects WHERE NAME = '" & BraleMex.Global.Database.DBPrefix & "_SETTINGS'"
             End If
 
             Try
-                Dim TestResult As OdbcDataReader = BraleMex.Global.Database.Read("SELECT " & CheckSettings & " FROM " & TableNameString, CommandBehavior.Default)
+                Dim TestResult As OdbcDataReader = BraleMex.Global.Database.Read("SELECT " & NameColumn & " FROM " & CatalogFilter, CommandBehavior.Default)
 
                 If TestResult.HasRows Then
                     InformationPanel.Visible = False

@@ -13,16 +13,16 @@ Partial Public Class Update
 
 		' Detection runs on the first request only; postbacks skip it.
 		If Not Page.IsPostBack Then
-			Dim PrimaryKey As String = ""
-			Dim TableType As String = ""
+			Dim NameColumn As String = ""
+			Dim CatalogFilter As String = ""
 			' The MySQL branch matches columns only within the current database schema. The
 			' other branch matches syscolumns by name across every table.
 			If Global.BraleMex.Global.Database.DBType = "MySQL" Then
-				PrimaryKey = "column_name"
-				TableType = "information_schema.columns WHERE table_schema = '" & Global.BraleMex.Global.Database.GetDBName() & "' AND column_name ="
+				NameColumn = "column_name"
+				CatalogFilter = "information_schema.columns WHERE table_schema = '" & Global.BraleMex.Global.Database.GetDBName() & "' AND column_name ="
 			Else
-				PrimaryKey = "NAME"
-				TableType = "syscolumns WHERE NAME ="
+				NameColumn = "NAME"
+				CatalogFilter = "syscolumns WHERE NAME ="
 			End If
 
 			' "-1" stays only when no probed column exists, which means a full install is
@@ -34,56 +34,56 @@ Partial Public Class Update
 				' CurrentVersion, so the newest column found decides. For example, if _TITLE
 				' and _AVATAR_SIZE exist but _TOPICS_FONTCOLOR does not, the result is "3.1".
 				' Probes for newer versions belong after the last one.
-				Dim sqlSel As String = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_TITLE'"
+				Dim sqlSel As String = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_TITLE'"
 				Dim Reader As OdbcDataReader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "1.1"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_SPAM_FILTER'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_SPAM_FILTER'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "1.2"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_TEMPLATE_NAME'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_TEMPLATE_NAME'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "1.3"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_MARGIN_SIDE'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_MARGIN_SIDE'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "2.0"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_MEMBER_VALIDATION'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_MEMBER_VALIDATION'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "2.2"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_MEMBER_PHOTOSIZE'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_MEMBER_PHOTOSIZE'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "3.0"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_AVATAR_SIZE'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_AVATAR_SIZE'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "3.1"
 				End If
 				Reader.Close()
 
-				sqlSel = "SELECT " & PrimaryKey & " FROM " & TableType & " '" & Global.BraleMex.Global.Database.DBPrefix & "_TOPICS_FONTCOLOR'"
+				sqlSel = "SELECT " & NameColumn & " FROM " & CatalogFilter & " '" & Global.BraleMex.Global.Database.DBPrefix & "_TOPICS_FONTCOLOR'"
 				Reader = Global.BraleMex.Global.Database.Read(sqlSel, CommandBehavior.Default)
 				If Reader.HasRows Then
 					CurrentVersion = "3.2"
